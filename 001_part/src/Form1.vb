@@ -206,9 +206,9 @@ Public Class Form1
             ' returns True, so the message in Form1_Load appears only when the folder is missing
             ' or a copy fails.
             For Each file In My.Computer.FileSystem.GetFiles(str_quellpfad)
-                ' Keeps the file name after the last backslash so it can be joined onto the target
-                ' folder.
-                int_position = InStrRev(file, "\")
+                ' Keeps the file name after the last directory separator so it can be joined onto
+                ' the target folder.
+                int_position = InStrRev(file, Path.DirectorySeparatorChar)
                 str_dateipfad = Mid(file, int_position + 1)
                 str_dateipfad = Path.Combine(str_zielpfad, str_dateipfad)
                 ' ### Kopie Starten ###
