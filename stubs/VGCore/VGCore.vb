@@ -20,8 +20,8 @@ Namespace VGCore
     End Class
 
     Public Class GMSManager
-        Public Function RunMacro(ModuleName As String, MacroName As String, ParamArray Parameters() As Object) As Object
-            Dim line As String = "RunMacro project=" & ModuleName & " macro=" & MacroName
+        Public Function RunMacro(Project As String, Macro As String, ParamArray Parameters() As Object) As Object
+            Dim line As String = "RunMacro project=" & Project & " macro=" & Macro
             For Each parameter In Parameters
                 line = line & " [" & TypeName(parameter) & " " & If(TypeOf parameter Is String, """" & parameter & """", CStr(parameter)) & "]"
             Next
