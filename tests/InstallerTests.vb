@@ -19,7 +19,7 @@ Public Class InstallRun
             corel.SetValue("ProgramsDir", "C:\Program Files\Corel\CorelDRAW Graphics Suite 2026\Programs64\")
             corel.Flush()
         End Using
-        Dim running = Start("mono", """" & Path.Combine(Work, "app", "App.exe") & """", Work)
+        Dim running = StartInstaller(Work)
         running.StandardOutput.ReadToEndAsync()
         EndedByItself = Finish(running, 60)
     End Sub
@@ -71,7 +71,7 @@ Public Class InstallerTests
     Public Sub WithoutVersionTheWindowStaysOpenUntilItsButtonIsClicked()
         Registry.ClassesRoot.DeleteSubKeyTree("CorelDRAW.Application", False)
         Dim work = InstallFolder("CWCorelCut.cmd")
-        Dim running = Start("mono", """" & Path.Combine(work, "app", "App.exe") & """", work)
+        Dim running = StartInstaller(work)
         Dim printed = running.StandardOutput.ReadToEndAsync()
         Try
             Dim window = Output("xdotool", "search --sync --name ""Cutwizzard install""", work)

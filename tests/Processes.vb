@@ -56,4 +56,9 @@ Public Module Processes
         Next
         Return work
     End Function
+
+    ''' <summary>Starts App.exe of such a folder as a user starts it, from the folder.</summary>
+    Public Function StartInstaller(work As String) As Process
+        Return Start("mono", """" & Path.Combine(work, "app", "App.exe") & """", work)
+    End Function
 End Module
