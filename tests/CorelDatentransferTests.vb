@@ -6,10 +6,11 @@ Imports Xunit
 Public Class CorelDatentransferTests
     Private Shared ReadOnly Program As String = """" & Path.Combine(Built, "CorelDatentransfer.exe") & """ "
 
-    ''' <summary>Runs the program while the CorelDRAW stand-in is up, and returns what it printed.</summary>
-    Private Shared Function WithCorel(arguments As String, Optional registered As Boolean = True) As String
+    ''' <summary>Runs the program while the CorelDRAW stand-in (2026, or the given "YEAR VERSION") is
+    ''' up, and returns what it printed.</summary>
+    Private Shared Function WithCorel(arguments As String, Optional registered As Boolean = True, Optional release As String = "") As String
         Dim work = ScratchFolder()
-        Dim corel = Output("bash", """" & Path.Combine(Root, "stubs", "coreldraw.sh") & """ start """ & work & """", work)
+        Dim corel = Output("bash", """" & Path.Combine(Root, "stubs", "coreldraw.sh") & """ start """ & work & """ " & release, work)
         Try
             If Not registered Then Registry.ClassesRoot.DeleteSubKeyTree("CorelDRAW.Application.27")
             Return Output("mono", Program & arguments, work)
@@ -31,6 +32,11 @@ Public Class CorelDatentransferTests
     <Fact>
     Public Sub ArgumentsAfterTextWriteIntoTheLastSlot()
         Assert.Equal("RunMacro project=CutWizard macro=CutWizardDT.Cut [Long 2] [String ""foo bar""]", WithCorel("Cut 2.5 foo 7 bar"))
+    End Sub
+
+    <Fact>
+    Public Sub CorelDraw2024RunsThroughItsOwnProgId()
+        Assert.Equal("RunMacro project=CutWizard macro=CutWizardDT.Cut", WithCorel("Cut", release:="2024 25"))
     End Sub
 
     <Fact>

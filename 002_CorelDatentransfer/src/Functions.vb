@@ -20,11 +20,11 @@ Module Functions
             If My.Computer.Registry.ClassesRoot.OpenSubKey("CorelDRAW.Application.27") IsNot Nothing Then
                 sCreateAppString = "CorelDRAW.Application.27"
             End If
-        ElseIf sCorelVersion.Contains("CorelDRAW") And sCorelVersion.Contains("CorelDRW") Then
+        ElseIf sCorelVersion.Contains("CorelDRAW") And sCorelVersion.Contains("2025") Then
             If My.Computer.Registry.ClassesRoot.OpenSubKey("CorelDRAW.Application.26") IsNot Nothing Then
                 sCreateAppString = "CorelDRAW.Application.26"
             End If
-        ElseIf sCorelVersion.Contains("CorelDRAW") And sCorelVersion.Contains("CorelDRW") Then
+        ElseIf sCorelVersion.Contains("CorelDRAW") And sCorelVersion.Contains("2024") Then
             If My.Computer.Registry.ClassesRoot.OpenSubKey("CorelDRAW.Application.25") IsNot Nothing Then
                 sCreateAppString = "CorelDRAW.Application.25"
             End If

@@ -19,6 +19,12 @@ Namespace VGCore
         End Sub
     End Class
 
+    ' CorelDRAW 2024
+    <ProgId("CorelDRAW.Application.25")>
+    Public Class Application25
+        Inherits Application
+    End Class
+
     Public Class GMSManager
         Public Function RunMacro(Project As String, Macro As String, ParamArray Parameters() As Object) As Object
             Dim line As String = "RunMacro project=" & Project & " macro=" & Macro
