@@ -51,8 +51,8 @@ Public Class InstallerTests
     <Fact>
     Public Sub AppLauncherValuesAreWritten()
         Const key = "HKEY_LOCAL_MACHINE\SOFTWARE\Corel\AppLauncher"
-        Assert.Equal("C:\\Program Files (x86)\\CutWizard5\\CWCorelPassermarks.cmd", Registry.GetValue(key, "CutWizard5 - Passermarken", Nothing))
-        Assert.Equal("C:\\Program Files (x86)\\CutWizard5\\CWCorelCut.cmd", Registry.GetValue(key, "CutWizard5 - Plotten / Schneiden", Nothing))
+        Assert.Equal("C:\Program Files (x86)\CutWizard5\CWCorelPassermarks.cmd", Registry.GetValue(key, "CutWizard5 - Passermarken", Nothing))
+        Assert.Equal("C:\Program Files (x86)\CutWizard5\CWCorelCut.cmd", Registry.GetValue(key, "CutWizard5 - Plotten / Schneiden", Nothing))
     End Sub
 
     <Fact>

@@ -24,8 +24,8 @@ Public Class Form1
         Dim keyPath As String = "SOFTWARE\Corel\AppLauncher"
         Dim valuePairs = New Dictionary(Of String, String) From
 {
-    {"CutWizard5 - Passermarken", "C:\\Program Files (x86)\\CutWizard5\\CWCorelPassermarks.cmd"},
-    {"CutWizard5 - Plotten / Schneiden", "C:\\Program Files (x86)\\CutWizard5\\CWCorelCut.cmd"}
+    {"CutWizard5 - Passermarken", "C:\Program Files (x86)\CutWizard5\CWCorelPassermarks.cmd"},
+    {"CutWizard5 - Plotten / Schneiden", "C:\Program Files (x86)\CutWizard5\CWCorelCut.cmd"}
 }
         For Each pair In valuePairs
             WriteRegistryValue(keyPath, pair.Key, pair.Value)
@@ -56,11 +56,12 @@ Public Class Form1
                 TextBox_Status.Text = Status
                 ' Pfad anpassen und Datei kopieren
                 Dim destinationFolder As String = ChangeDirectory(valueFromCorelKey)
-                CopyGmsFile(sourceFile, destinationFolder)
-                Console.WriteLine("Datei erfolgreich kopiert.")
-                Status = Status & vbCrLf & "Datei erfolgreich kopiert." & vbCrLf & "Installation erfolgreich beendet"
-                TextBox_Status.Text = Status
-                Me.Close()
+                If CopyGmsFile(sourceFile, destinationFolder) Then
+                    Console.WriteLine("Datei erfolgreich kopiert.")
+                    Status = Status & vbCrLf & "Datei erfolgreich kopiert." & vbCrLf & "Installation erfolgreich beendet"
+                    TextBox_Status.Text = Status
+                    Me.Close()
+                End If
             Else
                 Console.WriteLine("Kein Wert im neuen Schlüssel gefunden.")
                 Status = Status & vbCrLf & "Kein Wert im neuen Schlüssel gefunden."
@@ -217,6 +218,9 @@ Public Class Form1
             bln_copyStatus = True
         Catch ex As Exception
             ' A failing copy ends the loop; files copied before it stay in place.
+            Console.WriteLine("Fehler beim Kopieren der neuen Dateien: " & ex.Message)
+            Status = Status & vbCrLf & "Fehler beim Kopieren der neuen Dateien: " & ex.Message
+            TextBox_Status.Text = Status
             bln_copyStatus = False
             Return bln_copyStatus
         End Try
