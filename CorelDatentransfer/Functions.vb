@@ -11,7 +11,7 @@ Module Functions
         Dim VgCorel As VGCore.Application
         Dim vObjectToEdit() As Object
         Dim sMacroParameter As String
-        Dim sParameters As String
+        Dim sMacroName As String
         Dim iParameterNumber As Integer
         Dim sCreateAppString As String = ""
 
@@ -164,7 +164,7 @@ Module Functions
         ' This must be set before InitializeVBA so that the application opens nothing on startup.
         VgCorel.StartupMode = cdrAppStartupMode.cdrStartupDoNothing
         VgCorel.InitializeVBA()
-        sParameters = ""
+        sMacroName = ""
         iParameterNumber = 0
 
         ' Start with one empty slot. An empty first slot later means no object arguments were
@@ -176,8 +176,8 @@ Module Functions
         ' gets its own slot, and all text arguments are joined with spaces into one slot. Example:
         ' Cut 12 34 foo bar gives macro "CutWizardDT.Cut" with objects {12, 34, "foo bar"}.
         For Each sCommand In My.Application.CommandLineArgs
-            If String.IsNullOrEmpty(sParameters) Then
-                sParameters = "CutWizardDT." & sCommand
+            If String.IsNullOrEmpty(sMacroName) Then
+                sMacroName = "CutWizardDT." & sCommand
             Else
                 If Not String.IsNullOrEmpty(sCommand) Then
                     ' A new slot is added only once the first slot is filled and no text has been
@@ -207,7 +207,7 @@ Module Functions
             End If
         Next
         ' This is only reached empty when the command line has no arguments at all.
-        If String.IsNullOrEmpty(sParameters) Then
+        If String.IsNullOrEmpty(sMacroName) Then
             MsgBox("Internal error - no macroname found !", MsgBoxStyle.Critical, "Coreldatentransfer")
             End
         End If
@@ -216,9 +216,9 @@ Module Functions
             ' The object array is passed only if at least one non-empty argument followed the
             ' macro name. Otherwise the macro runs without parameters.
             If vObjectToEdit(0) IsNot Nothing Then
-                VgCorel.GMSManager.RunMacro("CutWizard", sParameters, vObjectToEdit)
+                VgCorel.GMSManager.RunMacro("CutWizard", sMacroName, vObjectToEdit)
             Else
-                VgCorel.GMSManager.RunMacro("CutWizard", sParameters)
+                VgCorel.GMSManager.RunMacro("CutWizard", sMacroName)
             End If
         Catch ex As Exception
             MsgBox("Fehler bei Makroaufruf: " & ex.Message.ToString)
