@@ -110,8 +110,7 @@ Public Class Form1
     Public Function ChangeDirectory(inputPath As String) As String
         Try
             ' Entfernen des letzten Backslash, falls vorhanden
-            Dim modifiedPath As String = System.IO.Path.Combine(System.IO.Directory.GetParent(inputPath.TrimEnd("\"c)).FullName, "Draw\GMS")
-            Return modifiedPath
+            Return System.IO.Path.Combine(System.IO.Directory.GetParent(inputPath.TrimEnd("\"c)).FullName, "Draw\GMS")
         Catch ex As Exception
             Console.WriteLine("Fehler: " & ex.Message)
             Status = Status & vbCrLf & "Fehler: " & ex.Message

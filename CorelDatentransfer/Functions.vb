@@ -157,7 +157,7 @@ Module Functions
             ' An empty server name creates the object on the local machine.
             VgCorel = CreateObject(sCreateAppString, "")
         Catch ex As Exception
-            MsgBox("Fehler bei Verbindung zu Corel VGCore: " & ex.Message.ToString)
+            MsgBox("Fehler bei Verbindung zu Corel VGCore: " & ex.Message)
             Exit Sub
         End Try
 
@@ -197,9 +197,9 @@ Module Functions
                         vObjectToEdit(iParameterNumber - 1) = CLng(sCommand)
                     Else
                         If String.IsNullOrEmpty(sMacroParameter) Then
-                            sMacroParameter = sCommand.ToString
+                            sMacroParameter = sCommand
                         Else
-                            sMacroParameter = sMacroParameter & " " & sCommand.ToString
+                            sMacroParameter = sMacroParameter & " " & sCommand
                         End If
                         vObjectToEdit(iParameterNumber - 1) = sMacroParameter
                     End If
@@ -221,7 +221,7 @@ Module Functions
                 VgCorel.GMSManager.RunMacro("CutWizard", sMacroName)
             End If
         Catch ex As Exception
-            MsgBox("Fehler bei Makroaufruf: " & ex.Message.ToString)
+            MsgBox("Fehler bei Makroaufruf: " & ex.Message)
         End Try
 
     End Sub
